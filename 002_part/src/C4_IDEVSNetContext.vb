@@ -1196,7 +1196,7 @@ L0:
         mintHGCallLevel -= 1
         If mintHGCallLevel <= 0 Then
             '' Note: I added this line in Beta to restore conflictive mouse pointers (provided from design)
-            Windows.Forms.Cursor.Current = mMousePointer
+            System.Windows.Forms.Cursor.Current = mMousePointer
         End If
 
     End Sub
@@ -1204,14 +1204,14 @@ L0:
     Public Sub IHostIDEContextCommands_HourglassOffFinal() Implements helpgen8._IHostIDEContextCommands.HourglassOffFinal
         ' Ends every nesting level at once, whatever the count.
         mintHGCallLevel = 0
-        Windows.Forms.Cursor.Current = mMousePointer
+        System.Windows.Forms.Cursor.Current = mMousePointer
     End Sub
 
     Public Sub IHostIDEContextCommands_HourglassOn() Implements helpgen8._IHostIDEContextCommands.HourglassOn
         '' Only save the current pointer state if HG was previously off...
         If mintHGCallLevel <= 0 Then
             mMousePointer = System.Windows.Forms.Cursor.Current
-            Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
+            System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
             ' DoEvents lets the wait cursor appear before long work starts. myDoevents puts the
             ' cursor back afterwards if message processing changed it.
             Me.myDoevents()
@@ -1226,7 +1226,7 @@ L0:
         ' Messages handled by DoEvents can change the current cursor. It is restored so an active
         ' wait cursor survives.
         Dim savepointer As System.Windows.Forms.Cursor = System.Windows.Forms.Cursor.Current
-        Windows.Forms.Application.DoEvents()
+        System.Windows.Forms.Application.DoEvents()
         System.Windows.Forms.Cursor.Current = savepointer
     End Sub
 

@@ -108,6 +108,17 @@ L0:
         Return lngNum
     End Function
 
+    ''' <summary>
+    ''' Escapes a caption for an XML attribute value: the ampersand first, then less-than, greater-than and the double quote.
+    ''' </summary>
+    Public Function ReplaceSpecialChars(ByVal vstr As String) As String
+        Dim rstr As String = Replace(vstr, "&", "&amp;")
+        rstr = Replace(rstr, "<", "&lt;")
+        rstr = Replace(rstr, ">", "&gt;")
+        rstr = Replace(rstr, """", "&quot;")
+        Return rstr
+    End Function
+
     Public Function ReplaceSpecialCharsToNormalChars(ByVal vstr As String) As String
         Dim rstr As String = vstr
 

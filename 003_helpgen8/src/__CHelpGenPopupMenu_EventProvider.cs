@@ -55,7 +55,7 @@ namespace helpgen8 {
               // cnt predates RemoveAt, so 1 means no sinks remain; the connection point is
               // released and both fields cleared so the next add starts over.
               if (cnt == 1) {
-                Marshal.ReleaseComObject(m_ConnectionPoint);
+                if (Marshal.IsComObject(m_ConnectionPoint)) Marshal.ReleaseComObject(m_ConnectionPoint);
                 m_ConnectionPoint = null;
                 m_aEventSinkHelpers = null;
               }

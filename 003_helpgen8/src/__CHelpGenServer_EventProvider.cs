@@ -53,7 +53,7 @@ namespace helpgen8 {
               // cnt was read before RemoveAt, so 1 means the list is now empty; nulling both
               // fields makes the next add call Init.
               if (cnt == 1) {
-                Marshal.ReleaseComObject(m_ConnectionPoint);
+                if (Marshal.IsComObject(m_ConnectionPoint)) Marshal.ReleaseComObject(m_ConnectionPoint);
                 m_ConnectionPoint = null;
                 m_aEventSinkHelpers = null;
               }
