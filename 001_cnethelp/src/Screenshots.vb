@@ -32,7 +32,7 @@ Public Class Screenshots
             Dim strAssembliesPath As String
             Dim KeyHKLM As RegistryKey
             Dim strRegistryAgentPath As String
-            Dim mhkey_path As String = "SOFTWARE\\4TOPS\\HTML Help Generator\\Visual Studio 2003"
+            Dim mhkey_path As String = "SOFTWARE\4TOPS\HTML Help Generator\Visual Studio 2003"
             KeyHKLM = Registry.LocalMachine.OpenSubKey(mhkey_path, True)
             ' A missing key or value throws here, which ends in the message box and a result of 1.
             strRegistryAgentPath = KeyHKLM.GetValue("InstallPath").ToString

@@ -1,0 +1,34 @@
+Imports System.Drawing
+Imports System.Windows.Forms
+
+''' <summary>A form of the tests' own: a tab control with two pages, a group box, a grid and a menu.</summary>
+Public Class dlgSample
+    Inherits Form
+
+    Friend WithEvents tabMain As New TabControl With {.Name = "tabMain", .Location = New Point(8, 30), .Size = New Size(300, 150), .TabIndex = 0}
+    Friend WithEvents pgOne As New TabPage With {.Name = "pgOne", .Text = "One"}
+    Friend WithEvents pgTwo As New TabPage With {.Name = "pgTwo", .Text = "Two"}
+    Friend WithEvents txtName As New TextBox With {.Name = "txtName", .Location = New Point(10, 10), .Size = New Size(100, 20), .TabIndex = 0}
+    Friend WithEvents grpSize As New GroupBox With {.Name = "grpSize", .Text = "Size <&> ""quoted""", .Location = New Point(10, 10), .Size = New Size(120, 80), .TabIndex = 0}
+    Friend WithEvents optSmall As New RadioButton With {.Name = "optSmall", .Text = "Small", .Location = New Point(5, 20), .Size = New Size(80, 20), .TabIndex = 0}
+    Friend WithEvents grdItems As New DataGridView With {.Name = "grdItems", .Location = New Point(8, 190), .Size = New Size(300, 80), .TabIndex = 1}
+    Friend WithEvents btnOK As New Button With {.Name = "btnOK", .Text = "OK", .Location = New Point(230, 280), .Size = New Size(75, 23), .TabIndex = 2}
+    Friend WithEvents mnuMain As New MenuStrip With {.Name = "mnuMain"}
+
+    Public Sub New()
+        Name = "dlgSample"
+        Text = "Sample"
+        ClientSize = New Size(320, 310)
+        pgOne.Controls.Add(txtName)
+        grpSize.Controls.Add(optSmall)
+        pgTwo.Controls.Add(grpSize)
+        tabMain.TabPages.AddRange({pgOne, pgTwo})
+        grdItems.Columns.Add("colItem", "Item")
+        grdItems.Columns.Add("colQuantity", "Quantity")
+        Dim mnuFile As New ToolStripMenuItem("&File") With {.Name = "mnuFile"}
+        mnuFile.DropDownItems.Add(New ToolStripMenuItem("&Open") With {.Name = "mnuFileOpen"})
+        mnuMain.Items.Add(mnuFile)
+        Controls.AddRange({tabMain, grdItems, btnOK, mnuMain})
+        MainMenuStrip = mnuMain
+    End Sub
+End Class
