@@ -41,7 +41,7 @@ namespace HelpGen {
         var forms = new List<Form>();
         foreach (Form form in Application.OpenForms) forms.Add(form);
         foreach (Form form in forms) {
-          if (form.Visible && m_Documented.Add(form.Handle)) Document(form.Handle.ToInt32());
+          if (!form.IsDisposed && form.Visible && m_Documented.Add(form.Handle)) Document(form.Handle.ToInt32());
         }
       } finally {
         m_Busy = false;

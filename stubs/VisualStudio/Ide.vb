@@ -8,7 +8,9 @@ Imports Extensibility
 <SeenAs(GetType(DTE), GetType(DTE2))>
 Public Class PlainDte
     Public ReadOnly Property Solution As New PlainSolution
-    Public ReadOnly Property Windows As New PlainWindows
+    Public ReadOnly Property Windows As New PlainWindows With {.Items = New List(Of PlainWindow) From {
+        New PlainWindow("Solution Explorer", "Tool"), New PlainWindow("Properties", "Tool"),
+        New PlainWindow("Toolbox", "Tool"), New PlainWindow("Output", "Tool")}}
     Public ReadOnly Property MainWindow As New PlainWindow("Microsoft Visual Studio", "MainWindow")
     Public ReadOnly Property StatusBar As New PlainStatusBar
     Public ReadOnly Property Commands As New PlainCommands
@@ -18,9 +20,7 @@ End Class
 
 <SeenAs(GetType(EnvDTE.Windows))>
 Public Class PlainWindows
-    Friend ReadOnly Items As New List(Of PlainWindow) From {
-        New PlainWindow("Solution Explorer", "Tool"), New PlainWindow("Properties", "Tool"),
-        New PlainWindow("Toolbox", "Tool"), New PlainWindow("Output", "Tool")}
+    Friend Items As New List(Of PlainWindow)
 
     Public ReadOnly Property Count As Integer
         Get
@@ -63,6 +63,10 @@ Public Class PlainWindow
 
     Public Sub Activate()
         Visible = True
+    End Sub
+
+    Public Sub Close(saveChanges As vsSaveChanges)
+        ProjectItem.CloseDesigner(saveChanges)
     End Sub
 End Class
 
@@ -123,7 +127,7 @@ Public Class Ide
     ''' <summary>Opens the projects as the solution; the first is the start-up project.</summary>
     Public Sub New(ParamArray paths As String())
         For Each path In paths
-            Plain.Solution.Projects.Items.Add(New PlainProject(path))
+            Plain.Solution.Projects.Items.Add(New PlainProject(path) With {.Windows = Plain.Windows})
         Next
         If Plain.Solution.Projects.Items.Count > 0 Then Plain.Solution.Properties.Item("StartUpProject").Value = Plain.Solution.Projects.Items(0).Name
         Dim tools As New PlainPopup With {.Caption = "&Tools"}

@@ -91,6 +91,8 @@ Public Class PlainProject
     Public Property IsDirty As Boolean
     Public Property Saved As Boolean = True
     Friend ReadOnly Folder As String
+    ''' <summary>The IDE's windows, where the designer windows of its items go.</summary>
+    Friend Windows As PlainWindows
 
     Public ReadOnly Property FileName As String
         Get
@@ -235,9 +237,36 @@ Public Class PlainProjectItem
         End Get
     End Property
 
+    Friend Surface As ComponentModel.Design.DesignSurface
+    Private window As PlainWindow
+
     Public Function get_IsOpen(viewKind As String) As Boolean
-        Return Document IsNot Nothing
+        Return window IsNot Nothing
     End Function
+
+    ''' <summary>Opens the item in its designer: a document window; an open item gives its window again.</summary>
+    Public Function Open(viewKind As String) As PlainWindow
+        If window Is Nothing Then
+            window = New PlainWindow(Name & " [Design]", "Document") With {.ProjectItem = Me}
+            window.Document = New PlainDocument With {.ProjectItem = Me}
+            window.Document.Windows.Items.Add(window)
+            window.Object = Designer.Load(Me)
+            Document = window.Document
+            ContainingProject.Windows.Items.Add(window)
+        End If
+        Return window
+    End Function
+
+    ''' <summary>Closes the designer: saved first when asked, else its changes are dropped.</summary>
+    Friend Sub CloseDesigner(saveChanges As vsSaveChanges)
+        If saveChanges = vsSaveChanges.vsSaveChangesYes Then Save("")
+        ContainingProject.Windows.Items.Remove(window)
+        window = Nothing
+        Document = Nothing
+        If Surface IsNot Nothing Then Surface.Dispose()
+        Surface = Nothing
+        Saved = True
+    End Sub
 
     Public Sub Save(fileName As String)
         Saved = True

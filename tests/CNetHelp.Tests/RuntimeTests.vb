@@ -86,21 +86,22 @@ Public Class ScreenshotsTests
         Printed(Sub() result = cnethelp.Screenshots.Init(Path.Combine(helpFolder, "Help.hgp")))
         Assert.Equal(0, result)
 
-        Dim form As New dlgSample
-        Dim picture = Path.Combine(helpFolder, "dlgSample.bmp")
-        Dim deadline = Date.Now.AddSeconds(20)
-        Dim timer As New Timer With {.Interval = 100}
-        AddHandler timer.Tick, Sub() If File.Exists(picture) OrElse Date.Now > deadline Then form.Close()
-        timer.Start()
-        Printed(Sub() Application.Run(form))
-        timer.Dispose()
-        Assert.True(File.Exists(picture))
-        Assert.True(File.Exists(Path.Combine(helpFolder, "dlgSample_tabMain_1.bmp")))
-        Dim xml As New XmlDocument
-        xml.Load(Path.Combine(helpFolder, "dlgSample.xml"))
-        Assert.Equal("dlgSample", xml.DocumentElement.GetAttribute("Name"))
-
-        Printed(AddressOf cnethelp.Screenshots.Dispose)
+        Try
+            Dim form As New dlgSample
+            Dim picture = Path.Combine(helpFolder, "dlgSample.bmp")
+            ' The dispatcher documents the form when the program is first idle; this handler comes after it.
+            Dim documented As EventHandler = Sub() If File.Exists(picture) Then form.Close()
+            AddHandler Application.Idle, documented
+            Printed(Sub() Application.Run(form))
+            RemoveHandler Application.Idle, documented
+            Assert.True(File.Exists(picture))
+            Assert.True(File.Exists(Path.Combine(helpFolder, "dlgSample_tabMain_1.bmp")))
+            Dim xml As New XmlDocument
+            xml.Load(Path.Combine(helpFolder, "dlgSample.xml"))
+            Assert.Equal("dlgSample", xml.DocumentElement.GetAttribute("Name"))
+        Finally
+            Printed(AddressOf cnethelp.Screenshots.Dispose)
+        End Try
         Assert.Equal("", HelpGen.CHelpGenServer.Instance.Send("<cmd name=""FormNamePrefix""><params /></cmd>"))
     End Sub
 

@@ -32,3 +32,44 @@ Public Class dlgSample
         MainMenuStrip = mnuMain
     End Sub
 End Class
+
+''' <summary>A form with a MainMenu, a component the designer sites under its field name.</summary>
+Public Class dlgClassic
+    Inherits Form
+
+    Private components As New System.ComponentModel.Container
+    Friend WithEvents mnuClassic As New MainMenu(components)
+    Friend WithEvents mnuEdit As New MenuItem("&Edit")
+    Friend WithEvents btnGo As New Button With {.Name = "btnGo", .Text = "Go", .Location = New Point(10, 10), .Size = New Size(75, 23), .TabIndex = 0}
+
+    Public Sub New()
+        Name = "dlgClassic"
+        mnuClassic.MenuItems.Add(mnuEdit)
+        Menu = mnuClassic
+        Controls.Add(btnGo)
+    End Sub
+End Class
+
+''' <summary>A user control of the tests' own.</summary>
+Public Class ctlAddress
+    Inherits UserControl
+
+    Friend WithEvents txtStreet As New TextBox With {.Name = "txtStreet", .Location = New Point(4, 4), .Size = New Size(120, 20), .TabIndex = 0}
+
+    Public Sub New()
+        Name = "ctlAddress"
+        Controls.Add(txtStreet)
+    End Sub
+End Class
+
+''' <summary>An ASP.NET page class of the tests' own, with its controls made in code.</summary>
+Public Class pgOrder
+    Inherits System.Web.UI.Page
+
+    Public Sub New()
+        Controls.Add(New System.Web.UI.WebControls.TextBox With {.ID = "txtCustomer"})
+        Controls.Add(New System.Web.UI.WebControls.Button With {.ID = "btnSend", .Text = "Send"})
+        Controls.Add(New System.Web.UI.WebControls.RequiredFieldValidator With {.ID = "valCustomer"})
+        Controls.Add(New System.Web.UI.WebControls.Label With {.ID = "lblNote"})
+    End Sub
+End Class
