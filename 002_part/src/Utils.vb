@@ -109,7 +109,8 @@ L0:
     End Function
 
     ''' <summary>
-    ''' Escapes a caption for an XML attribute value: the ampersand first, then less-than, greater-than and the double quote.
+    ''' Escapes a caption for an XML attribute value: the ampersand first, then less-than,
+    ''' greater-than and the double quote.
     ''' </summary>
     Public Function ReplaceSpecialChars(ByVal vstr As String) As String
         Dim rstr As String = Replace(vstr, "&", "&amp;")

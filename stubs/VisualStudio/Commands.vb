@@ -83,18 +83,13 @@ End Class
 
 <SeenAs(GetType(CommandBarControls))>
 Public Class PlainControls
-    Friend ReadOnly Items As New List(Of PlainControl)
+    Inherits PlainCollection(Of PlainControl)
+
     Private ReadOnly bar As PlainCommandBar
 
     Public Sub New(bar As PlainCommandBar)
         Me.bar = bar
     End Sub
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return Items.Count
-        End Get
-    End Property
 
     Public ReadOnly Property Parent As PlainCommandBar
         Get
@@ -122,10 +117,6 @@ Public Class PlainControls
 
     Public Function get_Item(index As Object) As PlainControl
         Return Items(CInt(index) - 1)
-    End Function
-
-    Public Function GetEnumerator() As IEnumerator
-        Return Items.GetEnumerator()
     End Function
 End Class
 

@@ -20,21 +20,11 @@ End Class
 
 <SeenAs(GetType(EnvDTE.Windows))>
 Public Class PlainWindows
-    Friend Items As New List(Of PlainWindow)
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return Items.Count
-        End Get
-    End Property
+    Inherits PlainCollection(Of PlainWindow)
 
     Public Function Item(index As Object) As PlainWindow
         If TypeOf index Is Integer Then Return Items(CInt(index) - 1)
         Return Items.First(Function(w) String.Equals(w.Caption, CStr(index), StringComparison.OrdinalIgnoreCase))
-    End Function
-
-    Public Function GetEnumerator() As IEnumerator
-        Return Items.ToList().GetEnumerator()
     End Function
 End Class
 

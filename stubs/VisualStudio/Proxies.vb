@@ -105,3 +105,18 @@ Public Module Proxies
         End Sub
     End Class
 End Module
+
+''' <summary>The collections' common members: Count and enumeration of a copy of the items.</summary>
+Public MustInherit Class PlainCollection(Of T)
+    Friend Items As New List(Of T)
+
+    Public ReadOnly Property Count As Integer
+        Get
+            Return Items.Count
+        End Get
+    End Property
+
+    Public Function GetEnumerator() As IEnumerator
+        Return Items.ToList().GetEnumerator()
+    End Function
+End Class

@@ -6,7 +6,7 @@ Imports EnvDTE
 
 <SeenAs(GetType(EnvDTE.Properties))>
 Public Class PlainProperties
-    Friend ReadOnly Items As New List(Of PlainProperty)
+    Inherits PlainCollection(Of PlainProperty)
 
     Public Sub New(ParamArray pairs As Object())
         For i = 0 To pairs.Length - 1 Step 2
@@ -20,16 +20,6 @@ Public Class PlainProperties
         Dim found = Items.FirstOrDefault(Function(p) String.Equals(p.Name, CStr(index), StringComparison.OrdinalIgnoreCase))
         If found Is Nothing Then Throw New ArgumentException("There is no property " & CStr(index))
         Return found
-    End Function
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return Items.Count
-        End Get
-    End Property
-
-    Public Function GetEnumerator() As IEnumerator
-        Return Items.GetEnumerator()
     End Function
 End Class
 
@@ -57,21 +47,11 @@ End Class
 
 <SeenAs(GetType(Projects))>
 Public Class PlainProjects
-    Friend ReadOnly Items As New List(Of PlainProject)
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return Items.Count
-        End Get
-    End Property
+    Inherits PlainCollection(Of PlainProject)
 
     Public Function Item(index As Object) As PlainProject
         If TypeOf index Is Integer Then Return Items(CInt(index) - 1)
         Return Items.First(Function(p) String.Equals(p.UniqueName, CStr(index), StringComparison.OrdinalIgnoreCase))
-    End Function
-
-    Public Function GetEnumerator() As IEnumerator
-        Return Items.GetEnumerator()
     End Function
 End Class
 
@@ -160,7 +140,8 @@ End Class
 
 <SeenAs(GetType(ProjectItems))>
 Public Class PlainProjectItems
-    Friend ReadOnly Items As New List(Of PlainProjectItem)
+    Inherits PlainCollection(Of PlainProjectItem)
+
     Public ReadOnly Property ContainingProject As PlainProject
 
     Public Sub New(project As PlainProject)
@@ -195,19 +176,9 @@ Public Class PlainProjectItems
         Next
     End Sub
 
-    Public ReadOnly Property Count As Integer
-        Get
-            Return Items.Count
-        End Get
-    End Property
-
     Public Function Item(index As Object) As PlainProjectItem
         If TypeOf index Is Integer Then Return Items(CInt(index) - 1)
         Return Items.First(Function(i) String.Equals(i.Name, CStr(index), StringComparison.OrdinalIgnoreCase))
-    End Function
-
-    Public Function GetEnumerator() As IEnumerator
-        Return Items.GetEnumerator()
     End Function
 End Class
 
