@@ -23,8 +23,7 @@ Public Class PlainWindows
     Inherits PlainCollection(Of PlainWindow)
 
     Public Function Item(index As Object) As PlainWindow
-        If TypeOf index Is Integer Then Return Items(CInt(index) - 1)
-        Return Items.First(Function(w) String.Equals(w.Caption, CStr(index), StringComparison.OrdinalIgnoreCase))
+        Return Find(index, Function(w) w.Caption)
     End Function
 End Class
 

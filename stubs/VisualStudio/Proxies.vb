@@ -119,4 +119,12 @@ Public MustInherit Class PlainCollection(Of T)
     Public Function GetEnumerator() As IEnumerator
         Return Items.ToList().GetEnumerator()
     End Function
+
+    ''' <summary>The item at that 1-based position, or whose key is that name; an absent one throws, as in Visual Studio.</summary>
+    Protected Function Find(index As Object, key As Func(Of T, String)) As T
+        If TypeOf index Is Integer Then Return Items(CInt(index) - 1)
+        Dim found = Items.FirstOrDefault(Function(i) String.Equals(key(i), CStr(index), StringComparison.OrdinalIgnoreCase))
+        If found Is Nothing Then Throw New ArgumentException("There is no " & GetType(T).Name.Substring("Plain".Length) & " " & CStr(index))
+        Return found
+    End Function
 End Class

@@ -14,12 +14,8 @@ Public Class PlainProperties
         Next
     End Sub
 
-    ''' <summary>The property of that name, or at that 1-based position; an absent one throws.</summary>
     Public Function Item(index As Object) As PlainProperty
-        If TypeOf index Is Integer Then Return Items(CInt(index) - 1)
-        Dim found = Items.FirstOrDefault(Function(p) String.Equals(p.Name, CStr(index), StringComparison.OrdinalIgnoreCase))
-        If found Is Nothing Then Throw New ArgumentException("There is no property " & CStr(index))
-        Return found
+        Return Find(index, Function(p) p.Name)
     End Function
 End Class
 
@@ -50,8 +46,7 @@ Public Class PlainProjects
     Inherits PlainCollection(Of PlainProject)
 
     Public Function Item(index As Object) As PlainProject
-        If TypeOf index Is Integer Then Return Items(CInt(index) - 1)
-        Return Items.First(Function(p) String.Equals(p.UniqueName, CStr(index), StringComparison.OrdinalIgnoreCase))
+        Return Find(index, Function(p) p.UniqueName)
     End Function
 End Class
 
@@ -177,8 +172,7 @@ Public Class PlainProjectItems
     End Sub
 
     Public Function Item(index As Object) As PlainProjectItem
-        If TypeOf index Is Integer Then Return Items(CInt(index) - 1)
-        Return Items.First(Function(i) String.Equals(i.Name, CStr(index), StringComparison.OrdinalIgnoreCase))
+        Return Find(index, Function(i) i.Name)
     End Function
 End Class
 
