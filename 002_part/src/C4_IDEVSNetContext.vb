@@ -1654,7 +1654,7 @@ L0:
                             ' Frames are not given focus.
                             If strCurTypeName <> "Frame" Then   '' in VB6 the Frames do not support the .SetFocus() method !!! Frames do not suports it directly
 300:
-                                ctl1.SetFocus()
+                                ctl1.Focus()
 310:
                             End If
 320:

@@ -65,8 +65,9 @@ Public Class RuntimeTests
     Public Sub ActivateComponentAndControlActOnTheProcessedForm()
         ProcessComponent(Hwnd)
         Assert.Equal(Hwnd, Ask("ActivateComponent", "ObjType=""2"" ObjName=""dlgSample"""))
-        Assert.Equal("True", Ask("ActivateControl", "ControlFullPath=""Form.dlgSample.TabControl.tabMain.Page.tabMain_1.[1]"" RuntimeFlag=""True"" SetFocusFlag=""False"""))
+        Assert.Equal("True", Ask("ActivateControl", "ControlFullPath=""Form.dlgSample.TabControl.tabMain.Page.tabMain_1.[1]"" RuntimeFlag=""True"" SetFocusFlag=""True"""))
         Assert.Equal(1, form.tabMain.SelectedIndex)
+        Assert.True(form.tabMain.Focused)
         Send("CloseComponent", "ObjType=""2"" ObjName=""dlgSample"" SaveComponentFlag=""False""")
         Assert.Equal("-1", Ask("ActivateComponent", "ObjType=""2"" ObjName=""dlgSample"""))
     End Sub
