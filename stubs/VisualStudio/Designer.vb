@@ -22,8 +22,13 @@ Public Module Designer
         Dim type = Assembly.LoadFrom(output).GetTypes().First(Function(t) t.Name = className)
 
         Dim surface As New DesignSurface
+        Dim changes = CType(surface.GetService(GetType(IComponentChangeService)), IComponentChangeService)
+        ' Visual Studio's designer keeps the Text the root's class gives it; Mono's clears it, so it is put back.
+        Dim rootText As String = Nothing
+        AddHandler changes.ComponentAdding, Sub(sender, e) If e.Component.GetType() Is type Then rootText = CType(e.Component, Windows.Forms.Control).Text
         surface.BeginLoad(type)
         Dim host = CType(surface.GetService(GetType(IDesignerHost)), IDesignerHost)
+        CType(host.RootComponent, Windows.Forms.Control).Text = rootText
         ' As in Visual Studio, the root's components that are not controls are sited under their field names.
         For Each field In type.GetFields(BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
             Dim component = TryCast(field.GetValue(host.RootComponent), IComponent)
@@ -32,7 +37,6 @@ Public Module Designer
             If component.Site IsNot Nothing AndAlso component.Site.Container IsNot host.Container Then component.Site.Container.Remove(component)
             If component.Site Is Nothing Then host.Container.Add(component, field.Name.TrimStart("_"c))
         Next
-        Dim changes = CType(host.GetService(GetType(IComponentChangeService)), IComponentChangeService)
         AddHandler changes.ComponentAdded, Sub(sender, e)
                                                item.Saved = False
                                                Console.WriteLine("Added " & e.Component.Site.Name & " to " & item.Name)
@@ -40,6 +44,24 @@ Public Module Designer
         item.Surface = surface
         Return host
     End Function
+
+    ''' <summary>Prints what a save would write into the designer's code for each HelpProvider on it.</summary>
+    Sub PrintHelp(surface As DesignSurface)
+        Dim host = CType(surface.GetService(GetType(IDesignerHost)), IDesignerHost)
+        For Each provider In host.Container.Components.OfType(Of Windows.Forms.HelpProvider)()
+            Console.WriteLine("  " & provider.Site.Name & ".HelpNamespace = " & provider.HelpNamespace)
+            PrintKeywords(provider, CType(host.RootComponent, Windows.Forms.Control))
+        Next
+    End Sub
+
+    ''' <summary>The control's help keyword, if it has one, then those of the controls inside it.</summary>
+    Private Sub PrintKeywords(provider As Windows.Forms.HelpProvider, control As Windows.Forms.Control)
+        Dim keyword = provider.GetHelpKeyword(control)
+        If Not String.IsNullOrEmpty(keyword) Then Console.WriteLine("  " & provider.Site.Name & ".HelpKeyword(" & control.Name & ") = " & keyword)
+        For Each child As Windows.Forms.Control In control.Controls
+            PrintKeywords(provider, child)
+        Next
+    End Sub
 
     ''' <summary>A designer host around an instance of the class the page's Inherits names, from the site's bin folder.</summary>
     Private Function LoadPage(item As PlainProjectItem) As Object

@@ -42,13 +42,26 @@ Public Class PlainWindow
         Me.Kind = kind
     End Sub
 
-    ''' <summary>The window's handle: the stand-in's windows are never shown.</summary>
+    ''' <summary>The window's handle: only a document window is shown, with its designer's view.</summary>
     Public ReadOnly Property HWnd As IntPtr
         Get
             If form Is Nothing Then form = New Form With {.Text = Caption}
             Return form.Handle
         End Get
     End Property
+
+    ''' <summary>Shows a designer's view in the window, so that it is laid out as on screen.</summary>
+    Friend Sub Show(view As Control)
+        view.Dock = DockStyle.Fill
+        form = New Form With {.Text = Caption}
+        form.Controls.Add(view)
+        form.Show()
+    End Sub
+
+    Friend Sub Hide()
+        If form IsNot Nothing Then form.Dispose()
+        form = Nothing
+    End Sub
 
     Public Sub Activate()
         Visible = True
@@ -137,6 +150,10 @@ Public Class Ide
     Public Sub Unload()
         Dim custom As Array = New Object() {}
         CType(AddIn, IDTExtensibility2).OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
+        ' As Visual Studio shuts down, it closes the designers left open.
+        For Each window In Plain.Windows.Items.Where(Function(w) w.ProjectItem IsNot Nothing).ToList()
+            window.Close(vsSaveChanges.vsSaveChangesNo)
+        Next
     End Sub
 
     Public Function QueryStatus(command As String) As vsCommandStatus

@@ -216,6 +216,7 @@ Public Class PlainProjectItem
             window.Document = New PlainDocument With {.ProjectItem = Me}
             window.Document.Windows.Items.Add(window)
             window.Object = Designer.Load(Me)
+            If Surface IsNot Nothing Then window.Show(CType(Surface.View, Control))
             Document = window.Document
             ContainingProject.Windows.Items.Add(window)
         End If
@@ -226,10 +227,11 @@ Public Class PlainProjectItem
     Friend Sub CloseDesigner(saveChanges As vsSaveChanges)
         If saveChanges = vsSaveChanges.vsSaveChangesYes Then Save("")
         ContainingProject.Windows.Items.Remove(window)
-        window = Nothing
-        Document = Nothing
         If Surface IsNot Nothing Then Surface.Dispose()
         Surface = Nothing
+        window.Hide()
+        window = Nothing
+        Document = Nothing
         Saved = True
     End Sub
 
@@ -237,6 +239,7 @@ Public Class PlainProjectItem
         Saved = True
         IsDirty = False
         Console.WriteLine("Saved " & Name)
+        If Surface IsNot Nothing Then Designer.PrintHelp(Surface)
     End Sub
 End Class
 

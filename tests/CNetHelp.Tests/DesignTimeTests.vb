@@ -61,12 +61,16 @@ Public Class DesignTimeTests
     Public Sub AWindowsFormIsDocumentedAndClosedAfterwards()
         Dim xml = ComponentXml(ProcessComponent("dlgSample"))
         Assert.Equal("dlgSample", xml.GetAttribute("Name"))
+        Assert.Equal("Sample", xml.GetAttribute("Text"))
         For Each control As XmlElement In xml.SelectNodes("//Controls/*[not(self::Page)]")
             Assert.Single(xml.SelectNodes("//*[@Name='" & control.GetAttribute("Name") & "']"))
             Assert.True(control.HasAttribute("Location") AndAlso control.HasAttribute("Size") AndAlso control.HasAttribute("TabIndex"), control.OuterXml)
         Next
         Assert.Equal({"tabMain_0", "tabMain_1"}, Names(xml, "Controls/TabControl[@Name='tabMain']/Controls/Page"))
-        Assert.True(CType(xml.SelectSingleNode("//Page[@Name='tabMain_1']"), XmlElement).HasAttribute("TabPageTab"))
+        Dim page = CType(xml.SelectSingleNode("//Page[@Name='tabMain_1']"), XmlElement)
+        Assert.True(page.HasAttribute("TabPageTab"))
+        ' Laid out in its document window as at run time: the pages of a 300 x 150 TabControl.
+        Assert.Equal({"4, 21", "293, 125"}, {page.GetAttribute("Location"), page.GetAttribute("Size")})
         Assert.Equal({"txtName"}, Names(xml, "//Page[@Name='tabMain_0']/Controls/*"))
         Assert.Equal({"optSmall"}, Names(xml, "//Page[@Name='tabMain_1']/Controls/GroupBox[@Name='grpSize']/Controls/*"))
         Assert.Equal({"colItem", "colQuantity"}, Names(xml, "Controls/DataGridView/Controls/*"))
