@@ -45,17 +45,22 @@ Public Class PlainWindow
     ''' <summary>The window's handle: only a document window is shown, with its designer's view.</summary>
     Public ReadOnly Property HWnd As IntPtr
         Get
+            Return Frame.Handle
+        End Get
+    End Property
+
+    Private ReadOnly Property Frame As Form
+        Get
             If form Is Nothing Then form = New Form With {.Text = Caption}
-            Return form.Handle
+            Return form
         End Get
     End Property
 
     ''' <summary>Shows a designer's view in the window, so that it is laid out as on screen.</summary>
     Friend Sub Show(view As Control)
         view.Dock = DockStyle.Fill
-        form = New Form With {.Text = Caption}
-        form.Controls.Add(view)
-        form.Show()
+        Frame.Controls.Add(view)
+        Frame.Show()
     End Sub
 
     Friend Sub Hide()
