@@ -33,9 +33,12 @@ Public Class Screenshots
             Dim KeyHKLM As RegistryKey
             Dim strRegistryAgentPath As String
             Dim mhkey_path As String = "SOFTWARE\4TOPS\HTML Help Generator\Visual Studio 2003"
-            KeyHKLM = Registry.LocalMachine.OpenSubKey(mhkey_path, True)
-            ' A missing key or value throws here, which ends in the message box and a result of 1.
-            strRegistryAgentPath = KeyHKLM.GetValue("InstallPath").ToString
+            ' Opened for reading only, which needs no administrator rights, and closed once read.
+            KeyHKLM = Registry.LocalMachine.OpenSubKey(mhkey_path, False)
+            Using KeyHKLM
+                ' A missing key or value throws here, which ends in the message box and a result of 1.
+                strRegistryAgentPath = KeyHKLM.GetValue("InstallPath").ToString
+            End Using
             ' Ensures a trailing backslash before the file name is appended.
             If strRegistryAgentPath.Substring(strRegistryAgentPath.Length - 1) <> "\" Then strRegistryAgentPath += "\"
             strAssembliesPath = strRegistryAgentPath & "CNetHelp.dll"

@@ -411,7 +411,7 @@ L1:
         '' where the HlpFiles call function looks for the Help file
         Dim custVal2 As Object
         Dim strProjectFolder As String = rDirNameFix(CurrentSourceProjectLocation)
-        Dim tstProject As EnvDTE.Project = CType(DesignTimeCurrentProject(), EnvDTE.Project)
+        Dim tstProject As EnvDTE.Project = CType(DesignTimeCurrentProject(CurrentSourceProjectName), EnvDTE.Project)
         Dim cfgMngr As EnvDTE.ConfigurationManager = tstProject.ConfigurationManager
         Dim cfg As EnvDTE.Configuration = cfgMngr.ActiveConfiguration
         Dim pOutputPath As EnvDTE.Property
@@ -443,7 +443,7 @@ L1:
     Friend Function ExecutableToRunFullPath() As String
         Dim result As String = ""
         Dim strOutputPath As String = rDirNameFix(FolderToCopyGeneratedChm())
-        Dim tstProject As EnvDTE.Project = CType(DesignTimeCurrentProject(), EnvDTE.Project)
+        Dim tstProject As EnvDTE.Project = CType(DesignTimeCurrentProject(CurrentSourceProjectName), EnvDTE.Project)
         Dim pOutputName As EnvDTE.Property
         For Each pOutputName In tstProject.Properties
             If pOutputName.Name = "OutputFileName" Then
@@ -1071,10 +1071,8 @@ L0:
             On Error Resume Next
             Dim cmp1 As EnvDTE.ProjectItem
             Dim fDirty As Boolean = False
-            ' This uses DesignTimeCurrentProject directly. A project chosen with
-            ' SetCurrentSourceProject is not consulted here, unless it is also the start-up or
-            ' fallback project.
-            Dim objPrj As EnvDTE.Project = DesignTimeCurrentProject()
+            ' The current source project, also when one was chosen with SetCurrentSourceProject.
+            Dim objPrj As EnvDTE.Project = DesignTimeCurrentProject(CurrentSourceProjectName)
             If Not objPrj Is Nothing Then
                 If objPrj.ProjectItems.Count > 0 Then
                     For Each cmp1 In objPrj.ProjectItems
@@ -1814,7 +1812,8 @@ L0:
     '' It works by running everything inside the Target App code child
     Friend Function TakeScreenshot(vlngObjectType As String, vstrObjectName As String, vstrPicFullPath As String, vstrHtmlFullPath As String) As Boolean
         ' vstrObjectName must be a form's window handle in decimal, and vlngObjectType must be
-        ' numeric text. The result is True when processing finishes and False on any error.
+        ' numeric text. The form's picture goes to vstrPicFullPath and its XML to vstrHtmlFullPath.
+        ' The result is True when both are written and False otherwise.
         Dim objFormProcessor As helpgen8.IClientFormProcessor
         Dim strFormNamePrefix As String
         Dim fCompIsInDesignView As Boolean
@@ -1846,17 +1845,24 @@ L0:
             '' #4 - Get a const ClientUIObjecet to process the screenshot
             Dim objCObject As New CClientUIObjectRawXml
             Dim strRtn As String
+            '' The live form stays open: there is no host IDE window.
             strRtn = objCObject.Get_(objFormProcessor, CInt(vlngObjectType), ctlMyWinForm,
-                                     intPictureSaveType, fCompIsInDesignView, strSourceProjectTypeName,
-                                     fReplaceHtml, Me.CurrentSourceProjectName)
+                                     0, fCompIsInDesignView, strSourceProjectTypeName,
+                                     True, Me.CurrentSourceProjectName)
             '' end of #4
+
+            '' #5 - Save the picture and the XML to the given paths
+            Dim lngPicResult As Integer = (New helpgen8.Screenshot).TakeWindowScreenshot(Integer.Parse(vstrObjectName), intPictureSaveType,
+                                     IO.Path.GetDirectoryName(vstrPicFullPath), IO.Path.GetFileName(vstrPicFullPath))
+            VB.FileIO.FileSystem.WriteAllText(vstrHtmlFullPath, strRtn, Not fReplaceHtml)
+            '' end of #5
 
             '' #9
             objFormProcessor.Terminate()   '' Only in screenshot code
             objFormProcessor = Nothing     '' Only in screenshot code
             '' end of #9
 
-            Return True
+            Return lngPicResult = 0
         Catch ex As Exception
             SEHErrorHandle(ex, "", "TakeScreenshot", mcstrModuleName)
             Return False

@@ -641,7 +641,7 @@ lError:
 			For Each ctlControl In rfrmActual.Controls
 				Dim strControlType As String
 				
-				strControlType = ctlControl.GetType.ToString()
+				strControlType = ctlControl.GetType.Name
 				Select Case strControlType
 					Case "TabControl"
 						
@@ -827,7 +827,7 @@ lError:
 						Case "DateTimePicker"
 						Case "MonthCalendar"
 						Case "DomainUpDown"
-						Case "NumberUpDown"
+						Case "NumericUpDown"
 						Case "TrackBar"
 						Case "ProgressBar"
 						Case "RichTextBox"

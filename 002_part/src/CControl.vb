@@ -40,9 +40,10 @@ Friend Class CControl
 	
 	Public Property Name() As String
 		Get
-			' Once resolved, the name is cached, so later property changes do not affect it.
+			' Once resolved, the name is cached, so later property changes do not affect it. With no
+			' "Name" property the name is left empty and comes from Caption below.
 			If Len(mstrName) = 0 Then
-				mstrName = mcolProperties("Name")
+				mcolProperties.TryGetValue("Name", mstrName)
 			End If
 			
 			If Len(mstrName) = 0 Then

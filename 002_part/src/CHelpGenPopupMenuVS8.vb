@@ -326,8 +326,7 @@ ErrHandler:
 40:     If myTemporaryCommandBarPopup Is Nothing = False Then
 50:         Connect.TraceLog.addMessage("Deleting commandBars", False)
 
-            ' The first Delete that fails jumps to the log line below, and the Deletes after it in
-            ' this list are skipped.
+            ' A Delete that fails is logged below, and the next one in this list is tried.
             On Error GoTo ErrHandlerDeletingCommandBars
 
 60:         newProjectCommand.Delete()
@@ -340,9 +339,10 @@ ErrHandler:
             ' Success path skips the deletion error log.
             GoTo lblNext
 
-' Logs the deletion failure without rethrowing, then falls through to lblNext.
+' Logs the deletion failure without rethrowing, then goes on with the next Delete.
 ErrHandlerDeletingCommandBars:
             Connect.TraceLog.addMessage("Deleting commandBars: " & Err.Number & "(" & Erl() & ") - " & Err.Description, False)
+            Resume Next
         End If
 
 lblNext:

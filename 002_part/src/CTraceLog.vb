@@ -116,9 +116,9 @@ L1:
     Private ReadOnly Property getWritePosition As Integer
         Get
             On Error GoTo L0
-            ' Points at the closing "</dataroot>", which is 11 characters long. A 1000-byte file
-            ' gives 989, so the next message is written over the old closing tag.
-            Return CInt(FileLen(traceLogFullPath) - Len(endLogXmlString))
+            ' The 1-based position of the closing "</dataroot>", which is 11 characters long. A
+            ' 1000-byte file gives 990, so the next message is written over the old closing tag.
+            Return CInt(FileLen(traceLogFullPath) - Len(endLogXmlString)) + 1
 L0:
             Resume L1
 L1:
@@ -127,7 +127,7 @@ L1:
             ' fresh log is created. Errors are no longer trapped here, so a second failure goes to
             ' the caller.
             createNewLog()
-            Return CInt(FileLen(traceLogFullPath) - Len(endLogXmlString))
+            Return CInt(FileLen(traceLogFullPath) - Len(endLogXmlString)) + 1
         End Get
     End Property
 
@@ -183,7 +183,8 @@ L1:
             mintFileNumber = CShort(FreeFile())
             FileOpen(mintFileNumber, traceLogFullPath, OpenMode.Binary, OpenAccess.Write)
             Seek(CInt(mintFileNumber), lngWritePos)
-            FilePut(mintFileNumber, "<" & mcstrLogMessageXmlTagName & ">" & xmlValue(vstrMessage) & "</" & mcstrLogMessageXmlTagName & ">" & vbCrLf, lngWritePos)
+            ' Written as UTF-8 bytes, the encoding the log declares.
+            FilePut(mintFileNumber, System.Text.Encoding.UTF8.GetBytes("<" & mcstrLogMessageXmlTagName & ">" & xmlValue(vstrMessage) & "</" & mcstrLogMessageXmlTagName & ">" & vbCrLf), lngWritePos)
             closeLogFile()
         End If
     End Sub

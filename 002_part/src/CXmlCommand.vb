@@ -96,7 +96,7 @@ L1:
 
         If Not UBound(avar) = -1 Then
             For i = LBound(avar) To UBound(avar) Step 2
-                strCommand = strCommand & avar(i) & "=""" & avar(i + 1) & """ "
+                strCommand = strCommand & avar(i) & "=""" & ReplaceSpecialChars(CStr(avar(i + 1))) & """ "
             Next i
         End If
 
@@ -125,7 +125,7 @@ L1:
         strCommand = "<cmd name=""" & mstrCommandName & """><params "
 
         For i = 1 To mcolParamNames.Count
-            strCommand = strCommand & mcolParamNames(i) & "=""" & mcolParamValues(i) & """ "
+            strCommand = strCommand & mcolParamNames(i) & "=""" & ReplaceSpecialChars(CStr(mcolParamValues(i))) & """ "
         Next
 
         strCommand = strCommand & "/>"
@@ -151,6 +151,8 @@ L1:
         objDOM = CreateObject("MSXML2.DOMDocument")
 
         bolRet = objDOM.LoadXML(vstrCommandText)
+        ' Text that is not well formed is an error, not a command without name or parameters.
+        If Not bolRet Then Err.Raise(vbObjectError + 1, mcstrModuleName & ".Deserialize", "Malformed command [" & vstrCommandText & "]: " & objDOM.ParseError.reason)
 
         ' The first node is taken to be the cmd element.
         objNode = objDOM.childNodes(0)

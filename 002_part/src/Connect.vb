@@ -233,13 +233,17 @@ ErrHandler:
 
 
     ''' <summary>
-    ''' Disposes the dispatcher, drops the context, then disconnects the client. Any exception ends
-    ''' the method silently, and the steps after it are skipped.
+    ''' Disposes the dispatcher, drops the context, then disconnects the client. Without a context
+    ''' InitScreenshotDispatcher never ran and the client, if any, is the menu's, so nothing is done.
+    ''' Any exception ends the method silently, and the steps after it are skipped.
     ''' </summary>
     Public Sub DisposeScreenshotDispatcher()
 
         Try
+            If mobjScreenshotRuntimeContext Is Nothing Then Exit Try
             If Not mobjScreenshotDispatcher Is Nothing Then mobjScreenshotDispatcher.Dispose()
+            ' Cleared so that the next screenshot starts a new dispatcher.
+            mobjScreenshotDispatcher = Nothing
 
             mobjScreenshotRuntimeContext = Nothing
 
@@ -270,8 +274,15 @@ ErrHandler:
 
         Try
 
-            ' On first use the dispatcher is created with the default project path.
-            If mobjScreenshotDispatcher Is Nothing Then InitScreenshotDispatcher()
+            ' On first use the dispatcher is created with the default project path. If it fails to
+            ' start, what was made is released and the Catch below reports the failure.
+            If mobjScreenshotDispatcher Is Nothing Then
+                Dim lngInitResult As Long = InitScreenshotDispatcher()
+                If lngInitResult <> 0 Then
+                    DisposeScreenshotDispatcher()
+                    Throw New ApplicationException("InitScreenshotDispatcher failed: " & lngInitResult)
+                End If
+            End If
 
             ' Set before the capture so the success path reports "OK". The Catch overwrites it on
             ' failure.

@@ -88,7 +88,7 @@ L0:
         On Error Resume Next
         If rlngFileNo Then
             FileClose(rlngFileNo)
-            If (Err.Number) Then rlngFileNo = 0
+            If Err.Number = 0 Then rlngFileNo = 0
         End If
     End Sub
     ''' <summary>

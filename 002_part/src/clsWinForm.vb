@@ -476,7 +476,7 @@ Friend Class clsWinForm
 
     ''' <summary>
     ''' The index goes to PropertyDescriptorCollection.Item, so it may be a position or a property
-    ''' name. Only a Windows form yields a wrapper. User controls, web items and WPF items give
+    ''' name. Only a Windows form or user control yields a wrapper. Web items and WPF items give
     ''' Nothing, and so do swallowed errors.
     ''' </summary>
     Default ReadOnly Property Properties(ByVal vstrPrpIndex As Object) As clsWinFormProperty
@@ -484,6 +484,8 @@ Friend Class clsWinForm
             Try
                 If Not (Me.mfrm Is Nothing) Then
                     Return New clsWinFormProperty(mfrm, Me.mpdc.Item(vstrPrpIndex))
+                ElseIf Not (Me.mctl Is Nothing) Then
+                    Return New clsWinFormProperty(mctl, Me.mpdc.Item(vstrPrpIndex))
                 ElseIf Not (Me.mwebFrm Is Nothing) Then
                     Return Nothing
                 ElseIf Not (Me.mobjWPFDocument Is Nothing) Then
@@ -1037,9 +1039,7 @@ Friend Class clsWinForm
                     Next
                     ' The header comes from the Header attribute, then the MenuItem.Header child
                     ' element, then Name. Items with none of these are skipped.
-                    If Len(strHeader) = 0 Then
-                        ' If the MenuItem.Header element is missing, this throws. The outer Catch
-                        ' then returns only the items gathered so far.
+                    If Len(strHeader) = 0 AndAlso objMenuItemNode.getElementsByTagName("MenuItem.Header").Length > 0 Then
                         strHeader = objMenuItemNode.getElementsByTagName("MenuItem.Header")(0).Text
                     End If
                     If Len(strHeader) = 0 Then

@@ -225,12 +225,12 @@ Class clsWinFormControl
                         If Not mfIsGridViewColumn Then
                             [Properties] = New clsWinFormProperty(mctl, mpdc.Item(vstrPrpIndex))
                         Else
-                            ' For a grid column, "caption" (any case) is read straight from the
-                            ' column, because it is not in the reflected property list.
+                            ' For a grid column, "caption" (any case) is its HeaderText, because
+                            ' caption is not in the reflected property list.
                             If IsNumeric(vstrPrpIndex) = False AndAlso _
                                 String.Compare(vstrPrpIndex.ToString.ToLower, "caption", True) = 0 _
                                     Then ''We cannot reflect caption
-                                [Properties] = mctl.Caption
+                                [Properties] = New clsWinFormProperty(mctl, mpdc.Item("HeaderText"))
                             Else
                                 [Properties] = New clsWinFormProperty(mctl, mpdc.Item(vstrPrpIndex))
                             End If
@@ -399,19 +399,16 @@ Class clsWinFormControl
                             Return _mintGridViewColLeft
                         Else
                             Dim rv As DataGridView = mctl.DataGridView
-                            ' Left is the row header width plus the widths of all columns before
-                            ' this one. For example, headers of 41 and preceding columns of 100
-                            ' and 60 give 201.
+                            ' Left is the row header width plus the widths of all visible columns
+                            ' shown before this one. For example, headers of 41 and preceding
+                            ' columns of 100 and 60 give 201.
                             _mintGridViewColLeft = rv.RowHeadersWidth
                             Dim rcol As DataGridViewColumn
-                            ' Columns are walked in collection order, and every width counts
-                            ' whatever the column's visibility. The walk stops at the first column
-                            ' with the same name; if none matches, all widths are summed.
+                            ' Columns count by display order, and hidden ones take no width.
                             For Each rcol In rv.Columns
-                                If rcol.Name = mctl.name Then
-                                    Exit For
+                                If rcol.Visible AndAlso rcol.DisplayIndex < mctl.DisplayIndex Then
+                                    _mintGridViewColLeft += rcol.Width
                                 End If
-                                _mintGridViewColLeft += rcol.Width
                             Next rcol
                             Return _mintGridViewColLeft
                         End If
@@ -564,7 +561,10 @@ Class clsWinFormControl
     ''*************************************************************************
     Public ReadOnly Property Parent() As Object
         Get
-            If Not mctl Is Nothing Then
+            If mfIsComponent Then
+                ' A component is not placed in a control, so it has no parent.
+                Parent = Nothing
+            ElseIf Not mctl Is Nothing Then
                 If Not mfIsGridViewColumn Then
                     Parent = mctl.Parent
                 Else
@@ -658,8 +658,8 @@ Class clsWinFormControl
     ''*************************************************************************
     Public ReadOnly Property IsWebControl() As Boolean
         Get
-            ' True whenever mctl is Nothing, which includes component wrappers.
-            IsWebControl = (mctl Is Nothing)
+            ' True only for a wrapper around a web control.
+            IsWebControl = (Not mwebCtl Is Nothing)
         End Get
     End Property
 

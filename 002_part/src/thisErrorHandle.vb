@@ -183,12 +183,13 @@ Module thisErrorHandle
     Public Sub ShowLogInNotePad(ByVal ret As System.Windows.Forms.DialogResult)
         Try
             If ret = DialogResult.OK Then
-                Dim proc As New Process
-                With proc.StartInfo
-                    .FileName = "Notepad.exe"
-                    .Arguments = Connect.TraceLog.traceLogFullPath
-                End With
-                proc.Start()
+                Using proc As New Process
+                    With proc.StartInfo
+                        .FileName = "Notepad.exe"
+                        .Arguments = Connect.TraceLog.traceLogFullPath
+                    End With
+                    proc.Start()
+                End Using
             End If
         Catch ex As Exception
         End Try

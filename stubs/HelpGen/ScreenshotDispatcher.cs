@@ -21,8 +21,10 @@ namespace HelpGen {
     private string m_Folder;
     private bool m_Busy;
 
-    /// <summary>0, and capturing starts, when the help project's folder exists; else RET_FAIL.</summary>
+    /// <summary>0, and capturing starts, when the help project's folder exists; else RET_FAIL.
+    /// An empty path is the default project, with no folder to document forms into: 0.</summary>
     public int Init4DotNetApp(string hgpFullPath) {
+      if (hgpFullPath.Length == 0) return 0;
       m_Folder = Path.GetDirectoryName(hgpFullPath);
       if (string.IsNullOrEmpty(m_Folder) || !Directory.Exists(m_Folder)) return RET_FAIL;
       Application.Idle += OnIdle;

@@ -123,8 +123,9 @@ namespace MSXML {
 
     public int Length { get { return m_Nodes.Count; } }
 
+    /// <summary>The node at that position, or null past either end, as in MSXML.</summary>
     public XMLDOMNode this[int index] {
-      get { return (XMLDOMNode)m_Nodes[index]; }
+      get { return index >= 0 && index < m_Nodes.Count ? (XMLDOMNode)m_Nodes[index] : null; }
     }
 
     public IEnumerator GetEnumerator() {

@@ -11,7 +11,8 @@ Public Class DesignTimeTests
 
     Private Const Xaml As String = "<Window x:Class=""Orders.Window1"" xmlns=""http://schemas.microsoft.com/winfx/2006/xaml/presentation""" &
         " xmlns:x=""http://schemas.microsoft.com/winfx/2006/xaml"" Title=""Order &amp; pay""><DockPanel><Menu><MenuItem Header=""_File"" Name=""mnuFile"">" &
-        "<MenuItem Header=""_Close"" Name=""mnuClose"" /></MenuItem></Menu><StackPanel><TextBox Name=""txtAmount"" /><Button Name=""btnPay"">Pay</Button>" &
+        "<MenuItem Header=""_Close"" Name=""mnuClose"" /></MenuItem><MenuItem Name=""mnuHelp"" /></Menu><StackPanel><TextBox Name=""txtAmount"" /><Button Name=""btnPay"">Pay</Button>" &
+        "<Button>Cancel</Button>" &
         "</StackPanel></DockPanel></Window>"
 
     Private ReadOnly ide As VisualStudio.Ide
@@ -98,7 +99,10 @@ Public Class DesignTimeTests
         Dim xml = ComponentXml(ProcessComponent("Window1"))
         Assert.Equal("Order & pay", xml.GetAttribute("Caption"))
         Assert.Equal({"btnPay", "txtAmount"}, Names(xml, "//Controls/*[@Name='txtAmount' or @Name='btnPay']"))
-        Assert.Equal({"mnuClose", "mnuFile"}, Names(xml, "Menu/MenuEntry"))
+        ' A control without a Name is named by its caption.
+        Assert.NotNull(xml.SelectSingleNode("//Controls/Button[@Name='Cancel']"))
+        ' A menu item without a header is named by its Name.
+        Assert.Equal({"mnuClose", "mnuFile", "mnuHelp"}, Names(xml, "Menu/MenuEntry"))
     End Sub
 
     <Fact>

@@ -56,7 +56,15 @@ Public Class RuntimeTests
 
     <Fact>
     Public Sub TakeScreenshotAndTheFormsName()
-        Assert.Equal("True", Ask("TakeScreenshot", "ObjName=""" & Hwnd & """ ObjType=""2"" PicFullPath="""" HTMLFullPath="""""))
+        Dim folder = MakeProject("Shots", Nothing)
+        Dim picture = Path.Combine(folder, "dlgSample.bmp"), html = Path.Combine(folder, "dlgSample.htm")
+        Assert.Equal("True", Ask("TakeScreenshot", "ObjName=""" & Hwnd & """ ObjType=""2"" PicFullPath=""" & picture & """ HTMLFullPath=""" & html & """"))
+        Using shot As New Drawing.Bitmap(picture)
+            Assert.Equal(form.Width, shot.Width)
+        End Using
+        Dim xml As New XmlDocument
+        xml.Load(html)
+        Assert.Equal("dlgSample", xml.DocumentElement.GetAttribute("Name"))
         Assert.Equal("dlgSample", Ask("GetWinFormNameByHWND", "HWND=""" & Hwnd & """"))
         Assert.Equal("", Ask("GetWinFormNameByHWND", "HWND=""" & form.txtName.Handle.ToInt32() & """"))
     End Sub
@@ -115,12 +123,30 @@ Public Class ScreenshotsTests
         Dim message As String = Nothing
         Dim result As Long
         Printed(Sub() result = addIn.TakeWindowScreenshot(form.Handle.ToInt32(), 2, helpFolder, "shot.jpg", message))
-        form.Close()
         Printed(AddressOf addIn.DisposeScreenshotDispatcher)
         Assert.Equal(0, result)
         Assert.Equal("OK", message)
         Using picture As New Drawing.Bitmap(Path.Combine(helpFolder, "shot.jpg"))
             Assert.Equal(form.Width, picture.Width)
         End Using
+
+        ' After Dispose the next screenshot starts the dispatcher and its client again.
+        Printed(Sub() result = addIn.TakeWindowScreenshot(form.Handle.ToInt32(), 1, helpFolder, "again.bmp", message))
+        form.Close()
+        Assert.Equal("dlg", Ask("FormNamePrefix"))
+        Printed(AddressOf addIn.DisposeScreenshotDispatcher)
+        Assert.Equal(0, result)
+    End Sub
+
+    <Fact>
+    Public Sub DisposeWithoutInitLeavesTheAddInsClientConnected()
+        Dim ide As New VisualStudio.Ide(VbProject("Orders", "WinExe"))
+        Printed(Sub() ide.Load())
+        Try
+            Printed(AddressOf CType(ide.AddIn, Connect).DisposeScreenshotDispatcher)
+            Assert.Equal("dlg", Ask("FormNamePrefix"))
+        Finally
+            Printed(AddressOf ide.Unload)
+        End Try
     End Sub
 End Class

@@ -45,8 +45,8 @@ Public Class SolutionTests
 
     <Fact>
     Public Sub AnUnsavedItemMakesTheProjectDirty()
+        ' Orders is not the start-up project.
         Send("SetCurrentSourceProject", "ProjectName=""Orders""")
-        ide.Dte.Solution.Properties.Item("StartUpProject").Value = "Orders"
         Assert.Equal("False", Ask("CurrentSourceProjectIsDirty"))
         OrdersItem("dlgOrder.vb").ProjectItems.Item("dlgOrder.Designer.vb").Saved = False
         Assert.Equal("True", Ask("CurrentSourceProjectIsDirty"))

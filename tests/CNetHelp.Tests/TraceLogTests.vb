@@ -47,6 +47,11 @@ Public Class TraceLogTests
         Assert.Equal(2, msgs.Count)
         Assert.Equal("first <a href=""x"">&</a>", msgs(0).InnerText)
         Assert.Equal("second", msgs(1).InnerText)
+        ' Each message on a line of its own: none overwrites the line end before it.
+        Assert.EndsWith(vbCrLf & "<msg>second</msg>" & vbCrLf & "</dataroot>", File.ReadAllText(LogFile("trace.xml")))
+        ' Written in the UTF-8 the log declares.
+        Assert.Equal(0, log.addMessage("café"))
+        Assert.Equal("café", Messages("trace.xml")(2).InnerText)
 
         Dim doc As New XmlDocument
         doc.Load(LogFile("trace.xml"))

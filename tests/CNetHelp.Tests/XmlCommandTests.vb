@@ -30,4 +30,20 @@ Public Class XmlCommandTests
         command.Deserialize(Sample)
         Assert.Equal("", command.GetParamValue("missing"))
     End Sub
+
+    <Fact>
+    Public Sub ValuesWithMarkupCharactersGoThroughBuildAndSerialize()
+        Dim value = "C:\R&D\""<x>"".txt"
+        Dim built = New CXmlCommand().Build("Test", "Path", value)
+        Assert.Equal(value, built.GetParamValue("Path"))
+        Dim command As New CXmlCommand
+        command.Deserialize(built.Serialize())
+        Assert.Equal("Test", command.Name)
+        Assert.Equal(value, command.GetParamValue("Path"))
+    End Sub
+
+    <Fact>
+    Public Sub MalformedTextIsAnError()
+        Assert.ThrowsAny(Of Exception)(Function() New CXmlCommand().Deserialize("<cmd name=""Test""><params a=""x & y"" /></cmd>"))
+    End Sub
 End Class
