@@ -47,7 +47,10 @@ Public Class Screenshots
             mt = obj.GetType("Connect")
             mobj = mt.InvokeMember("InitScreenshotDispatcher", mbflags Or BindingFlags.CreateInstance, Nothing, Nothing, Nothing)
             Dim args As Object() = {mhgpFileFullPath}
-            mt.InvokeMember("InitScreenshotDispatcher", mbflags Or BindingFlags.InvokeMethod, Nothing, mobj, args)
+            ' A dispatcher that fails to start ends in the message box and a result of 1 as well.
+            If CLng(mt.InvokeMember("InitScreenshotDispatcher", mbflags Or BindingFlags.InvokeMethod, Nothing, mobj, args)) <> 0 Then
+                Throw New ApplicationException("the screenshot dispatcher did not start")
+            End If
             ipResult = 0
 
         Catch ex As Exception
