@@ -10,7 +10,7 @@ Module Program
         If args.Length > 0 Then
             ' As an installer would, record where the add-in is (its build folder), ending in a separator.
             Using key = Registry.LocalMachine.CreateSubKey("SOFTWARE\4TOPS\HTML Help Generator\Visual Studio 2003")
-                key.SetValue("InstallPath", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "002_part", "src", "bin", "Debug", "net48")) & Path.DirectorySeparatorChar)
+                key.SetValue("InstallPath", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "CNetHelp", "bin", "Debug", "net48")) & Path.DirectorySeparatorChar)
             End Using
             cnethelp.Screenshots.Init(args(0))
             ' The form's own picture is the last thing the help generator writes: then the program ends.
