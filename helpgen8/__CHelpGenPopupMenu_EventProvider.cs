@@ -12,12 +12,12 @@ namespace helpgen8 {
     private System.Runtime.InteropServices.ComTypes.IConnectionPoint m_ConnectionPoint;
     /// <summary>
     /// Runs lazily on the first add, and again after the last handler is removed, against the
-    /// connection point with this fixed id.
+    /// connection point whose id is the source interface's.
     /// </summary>
     private void Init() {
       System.Runtime.InteropServices.ComTypes.IConnectionPoint pCP = null;
-      Guid g1087179ad4c7bb141a9b43ac41c0050a62 = new System.Guid(new byte[] { 16,135,17,151,76,123,241,65,169,67,172,65,192,5,10,98 });
-      m_ConnectionPointContainer.FindConnectionPoint(ref g1087179ad4c7bb141a9b43ac41c0050a62, out pCP);
+      Guid iidSourceInterface = typeof(__CHelpGenPopupMenu).GUID;
+      m_ConnectionPointContainer.FindConnectionPoint(ref iidSourceInterface, out pCP);
       m_ConnectionPoint = (System.Runtime.InteropServices.ComTypes.IConnectionPoint)pCP;
       m_aEventSinkHelpers = new System.Collections.ArrayList();
     }

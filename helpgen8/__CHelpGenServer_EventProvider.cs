@@ -11,13 +11,13 @@ namespace helpgen8 {
     private System.Collections.ArrayList m_aEventSinkHelpers;
     private System.Runtime.InteropServices.ComTypes.IConnectionPoint m_ConnectionPoint;
     /// <summary>
-    /// Finds the connection point for the event interface with the fixed id below and starts an
+    /// Finds the connection point whose id is the source interface's and starts an
     /// empty sink list; runs again after the last handler is removed.
     /// </summary>
     private void Init() {
       System.Runtime.InteropServices.ComTypes.IConnectionPoint pCP = null;
-      Guid g62e15c80 = new System.Guid(new byte[] { 193,212,92,98,193,181,246,65,173,4,61,18,98,54,23,146 });
-      m_ConnectionPointContainer.FindConnectionPoint(ref g62e15c80, out pCP);
+      Guid iidSourceInterface = typeof(__CHelpGenServer).GUID;
+      m_ConnectionPointContainer.FindConnectionPoint(ref iidSourceInterface, out pCP);
       m_ConnectionPoint = (System.Runtime.InteropServices.ComTypes.IConnectionPoint)pCP;
       m_aEventSinkHelpers = new System.Collections.ArrayList();
     }
