@@ -39,21 +39,21 @@ Friend Class CControlsCollection
 		End If
 	End Sub
 	
-	Private Sub Class_Initialize_Renamed()
+	Private Sub Class_Initialize()
 		mcolControls = New Collection
 	End Sub
 	
 	Public Sub New()
 		MyBase.New()
-		Class_Initialize_Renamed()
+		Class_Initialize()
 	End Sub
 	
-	Private Sub Class_Terminate_Renamed()
+	Private Sub Class_Terminate()
 		mcolControls = Nothing
 	End Sub
 	
 	Protected Overrides Sub Finalize()
-		Class_Terminate_Renamed()
+		Class_Terminate()
 		MyBase.Finalize()
 	End Sub
 	

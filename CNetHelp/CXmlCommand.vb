@@ -29,7 +29,7 @@ Friend Class CXmlCommand
 
     Private mstrCommandName As String
 
-    Private Sub Class_Initialize_Renamed()
+    Private Sub Class_Initialize()
         mcolParamNames = New Collection
         mcolParamValues = New Collection
         mstrText = ""
@@ -37,7 +37,7 @@ Friend Class CXmlCommand
 
     Public Sub New()
         MyBase.New()
-        Class_Initialize_Renamed()
+        Class_Initialize()
     End Sub
 
     Public ReadOnly Property Name() As String

@@ -28,7 +28,7 @@ errExit:
         Exit Sub
     End Sub
 
-    Public Sub Reset_Renamed()
+    Public Sub Reset()
         On Error Resume Next
         ' Only a window that was visible at Init is restored. Each assignment is still tried if an
         ' earlier one fails, and calling this before Init does nothing.

@@ -9,7 +9,7 @@ Module thisErrorHandle
     ''' Reports a VB error object to the help generator server. The user sees nothing unless that
     ''' report throws; then the error is logged, shown with OK/Cancel, and OK opens the trace log.
     ''' </summary>
-    Public Sub ErrorHandle(ByRef Err_Renamed As ErrObject, Optional ByRef Line As Integer = 0, Optional ByRef ExtraInfo As String = "", Optional ByRef Procedure_ As String = "", Optional ByRef Module_ As String = "")
+    Public Sub ErrorHandle(ByRef ErrObj As ErrObject, Optional ByRef Line As Integer = 0, Optional ByRef ExtraInfo As String = "", Optional ByRef Procedure_ As String = "", Optional ByRef Module_ As String = "")
         Dim strDescription As String
         Dim lngNumber As Long
         Dim strSource As String
@@ -25,13 +25,13 @@ Module thisErrorHandle
         Title = "CNetHelp Error"
 
         IamCatchingWith = 30
-        lngNumber = Err_Renamed.Number
+        lngNumber = ErrObj.Number
 
         IamCatchingWith = 40
-        strDescription = Err_Renamed.Description
+        strDescription = ErrObj.Description
 
         IamCatchingWith = 50
-        strSource = Err_Renamed.Source
+        strSource = ErrObj.Source
 
         IamCatchingWith = 60
         strError = lngNumber & ": " & strDescription
