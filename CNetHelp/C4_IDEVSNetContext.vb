@@ -409,7 +409,6 @@ L1:
         '' The HLP file must be copied to the folder of the 
         '' .ocx or .exe file because at runtime, it's the location
         '' where the HlpFiles call function looks for the Help file
-        Dim custVal2 As Object
         Dim strProjectFolder As String = rDirNameFix(CurrentSourceProjectLocation)
         Dim tstProject As EnvDTE.Project = CType(DesignTimeCurrentProject(CurrentSourceProjectName), EnvDTE.Project)
         Dim cfgMngr As EnvDTE.ConfigurationManager = tstProject.ConfigurationManager
@@ -418,8 +417,7 @@ L1:
         Dim strOutputPath As String
         For Each pOutputPath In cfg.Properties
             If pOutputPath.Name = "OutputPath" Then
-                custVal2 = pOutputPath.Value
-                strOutputPath = CStr(custVal2)
+                strOutputPath = CStr(pOutputPath.Value)
                 If System.IO.Path.IsPathRooted(strOutputPath) Then
                     result = rDirNameFix(strOutputPath)
                 Else
@@ -789,11 +787,11 @@ L1:
         Try
             Dim ipj As EnvDTE.Project
             Dim prjs As EnvDTE.Projects = robjApp.Solution.Projects
-            Dim mrator As IEnumerator = prjs.GetEnumerator()
+            Dim enumerator As IEnumerator = prjs.GetEnumerator()
             Dim idx As Long = 1
-            mrator.Reset()
-            Do While mrator.MoveNext()
-                ipj = CType(mrator.Current, EnvDTE.Project)
+            enumerator.Reset()
+            Do While enumerator.MoveNext()
+                ipj = CType(enumerator.Current, EnvDTE.Project)
                 If idx = vlngIdx AndAlso isLegalProject(ipj) Then
                     Dim x As String = ipj.Name
                     Return ipj
@@ -863,7 +861,6 @@ L1:
     ''' B and dll C, and no name match, B is returned. Projects of type -1 are never chosen.
     ''' </summary>
     Private Function DesignTimeCurrentProject(Optional projectName As String = "") As EnvDTE.Project
-        Dim rtn2 As String = ""
         Dim rtn As EnvDTE.Project = Nothing
         Dim startProject As String = ""
         Dim idx As Long = -1
@@ -872,20 +869,19 @@ L1:
 
         Try
             Dim typ As Long
-            Dim objAppVersion As EnvDTE.DTE = mobjApp
             Dim s As String
 
             ' This is read before the loop. If reading StartUpProject throws, no project is
             ' examined and Nothing is returned, even when projectName is given. At runtime mobjApp
             ' is Nothing, so the same path also yields Nothing.
-            startProject = getVS8ASPNetProjectName(CStr(objAppVersion.Solution.Properties.Item("StartUpProject").Value))
+            startProject = getVS8ASPNetProjectName(CStr(mobjApp.Solution.Properties.Item("StartUpProject").Value))
 
             If projectName.Length > 0 Then
                 startProject = projectName
             End If
-            For idx = 1 To objAppVersion.Solution.Projects.Count
+            For idx = 1 To mobjApp.Solution.Projects.Count
                 '' mobjAppDTE2.Solution.Projects.Item(n) requires the project name!!!
-                eprj = getProject(objAppVersion, idx)
+                eprj = getProject(mobjApp, idx)
                 If Not eprj Is Nothing Then
                     typ = getProjectOutputType(eprj)
                     s = getVS8ASPNetProjectName(eprj.Name)
@@ -897,25 +893,21 @@ L1:
                         Case 0 : If startTyp <> 0 Then
                                 '   ' engage == DLL -> the highest priority type of project
                                 startTyp = 0
-                                rtn2 = s
                                 rtn = eprj
                             End If
                         Case 1 : If startTyp = -1 Then
                                 '   ' engage == EXE -> the intermediate priority type of project
                                 startTyp = 1
-                                rtn2 = s
                                 rtn = eprj
                             End If
                         Case 2 : If startTyp = -1 Then
                                 '   ' engage == "Windows Class Library or Windows Control Library" -> the lowest priority type of project
                                 startTyp = 2
-                                rtn2 = s
                                 rtn = eprj
                             End If
                         Case 98 : If startTyp = -1 Then
                                 '   ' "WebServiceCacheItem or Web Site" projects
                                 startTyp = 98
-                                rtn2 = s
                                 rtn = eprj
                             End If
                     End Select
@@ -990,7 +982,6 @@ L1:
         End If
         Try
             Dim prj As EnvDTE.Project
-            Dim objAppVersion As EnvDTE.DTE = mobjApp
             prj = DesignTimeCurrentProject(vstrProjectName)
             If Not prj Is Nothing Then
                 mobjCurrentProject = New CSourceProjectEmulator(prj)
@@ -1391,7 +1382,7 @@ L0:
     Public Sub IHostIDEContextCommands_SaveMakeRun(vfSaveAppChanges As Boolean, vfMakeApp As Boolean, vfRunApp As Boolean) Implements helpgen8._IHostIDEContextCommands.SaveMakeRun
         Try
             Dim cmp As EnvDTE.ProjectItem
-            Dim nFiles, edx As Short
+            Dim nFiles As Short
             Dim intCompSaves As Integer = 0
             Dim exePath, exeName As String
 
@@ -1439,7 +1430,7 @@ L0:
         On Error Resume Next
         ' Gives the name of an accepted project, or "" on error or rejection.
         If isLegalProject(CType(vbp, EnvDTE.Project)) Then
-            Return CStr(CType(vbp, EnvDTE.Project).Name)
+            Return CType(vbp, EnvDTE.Project).Name
         End If
         Return ""
     End Function
@@ -1575,7 +1566,7 @@ L0:
             Dim strForm As String
             Dim strObjKind As String
             Dim strName As String
-            Dim iryCtl As System.Windows.Forms.TabControl
+            Dim ctlTab As System.Windows.Forms.TabControl
             Dim intCollIdx As Integer
             Dim intTidx As Integer
             Dim strCurTypeName As String
@@ -1668,9 +1659,9 @@ L0:
                     ctl1 = dlg.GetControlByName(Nothing, arrNames(intCollIdx - 1))
 360:
 370:
-                    iryCtl = CType(ctl1, System.Windows.Forms.TabControl)
+                    ctlTab = CType(ctl1, System.Windows.Forms.TabControl)
 380:
-                    iryCtl.SelectedIndex = intTidx
+                    ctlTab.SelectedIndex = intTidx
 390:
                     robjFormProcessor.myDoevents()
 400:
@@ -1747,12 +1738,8 @@ L0:
         ' the cast, which also gives "".
         Try
             Dim thisform As System.Windows.Forms.Form
-            Dim wnd As IntPtr
-            Dim Buffer As IntPtr = System.Runtime.InteropServices.Marshal.AllocHGlobal(IntPtr.Size)
-            System.Runtime.InteropServices.Marshal.WriteIntPtr(Buffer, New IntPtr(vintHwnd))
-            wnd = System.Runtime.InteropServices.Marshal.ReadIntPtr(Buffer)
-            System.Runtime.InteropServices.Marshal.FreeHGlobal(Buffer)
-            thisform = CType((System.Windows.Forms.Control.FromHandle(wnd)), System.Windows.Forms.Form)
+            Dim wnd As New IntPtr(vintHwnd)
+            thisform = CType(System.Windows.Forms.Control.FromHandle(wnd), System.Windows.Forms.Form)
             If Not thisform Is Nothing Then
                 Return thisform.Name
             End If
@@ -1769,13 +1756,8 @@ L0:
         ' non-Form controls.
         Try
             Dim thisform As System.Windows.Forms.Form
-            Dim wnd As IntPtr
-            Dim Buffer As IntPtr = System.Runtime.InteropServices.Marshal.AllocHGlobal(IntPtr.Size)
-
-            System.Runtime.InteropServices.Marshal.WriteIntPtr(Buffer, New IntPtr(vintHwnd))   '' ' Pointer to the window
-            wnd = System.Runtime.InteropServices.Marshal.ReadIntPtr(Buffer)
-            System.Runtime.InteropServices.Marshal.FreeHGlobal(Buffer)
-            thisform = CType((System.Windows.Forms.Control.FromHandle(wnd)), System.Windows.Forms.Form)
+            Dim wnd As New IntPtr(vintHwnd)   '' ' Pointer to the window
+            thisform = CType(System.Windows.Forms.Control.FromHandle(wnd), System.Windows.Forms.Form)
             If Not thisform Is Nothing Then
                 Return thisform
             Else
@@ -1810,8 +1792,8 @@ L0:
 
     '' This is the modern "runtime" implementation.
     '' It works by running everything inside the Target App code child
-    Friend Function TakeScreenshot(vlngObjectType As String, vstrObjectName As String, vstrPicFullPath As String, vstrHtmlFullPath As String) As Boolean
-        ' vstrObjectName must be a form's window handle in decimal, and vlngObjectType must be
+    Friend Function TakeScreenshot(vstrObjectType As String, vstrObjectName As String, vstrPicFullPath As String, vstrHtmlFullPath As String) As Boolean
+        ' vstrObjectName must be a form's window handle in decimal, and vstrObjectType must be
         ' numeric text. The form's picture goes to vstrPicFullPath and its XML to vstrHtmlFullPath.
         ' The result is True when both are written and False otherwise.
         Dim objFormProcessor As helpgen8.IClientFormProcessor
@@ -1831,7 +1813,6 @@ L0:
 
             Dim fReplaceHtml As Boolean = True
             Dim intPictureSaveType As Long = -1
-            Dim strPicSubFolder As String
 
             '' #2 - Get a Winforms Client Wrapper on the object
             Dim frmWinForm As System.Windows.Forms.Form = GetWinFormByHwnd(Integer.Parse(vstrObjectName))                      '' Get a reference to the Winform set by the last call to the OnClick method
@@ -1846,7 +1827,7 @@ L0:
             Dim objCObject As New CClientUIObjectRawXml
             Dim strRtn As String
             '' The live form stays open: there is no host IDE window.
-            strRtn = objCObject.Get_(objFormProcessor, CInt(vlngObjectType), ctlMyWinForm,
+            strRtn = objCObject.Get_(objFormProcessor, CInt(vstrObjectType), ctlMyWinForm,
                                      0, fCompIsInDesignView, strSourceProjectTypeName,
                                      True, Me.CurrentSourceProjectName)
             '' end of #4
