@@ -775,8 +775,7 @@ L1:
     ''' AreThereAnySourceProjectsOpened all go through this filter.
     ''' </summary>
     Private Function isLegalProject(ByVal rprj As EnvDTE.Project) As Boolean
-        Dim rtn As Boolean = True
-        Return rtn
+        Return True
     End Function
 
     ''' <summary>

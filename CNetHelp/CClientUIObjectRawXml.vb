@@ -14,17 +14,6 @@ Friend Class CClientUIObjectRawXml
 	
 	
 	''' <summary>
-	''' Any value CInt cannot convert gives 0 instead of an exception.
-	''' </summary>
-	Private Function myCInt(ByVal vstr As String) As Integer
-		Try
-			myCInt = CInt(vstr)
-		Catch
-			myCInt = 0
-		End Try
-	End Function
-	
-	''' <summary>
 	''' Returns "" when no live form or report is found. On an exception the error is logged and the
 	''' XML built up to that point is returned.
 	''' </summary>
@@ -92,7 +81,7 @@ Friend Class CClientUIObjectRawXml
 			
 			Call Connect.TraceLog.addMessage("CnetHelp8.Get_(1): hwnd0 = " & lngHwnd0 & ", hwnd = " & lngHwnd, False)
 			
-			strRetXml = FormStartXml(strTag, strCompNamePrefix, strFormName, robjFormProcessor.ComponentCaptionGet(rfrmActual), myCInt(CStr(lngWidth)), myCInt(CStr(lngHeight)), robjFormProcessor.BorderStyle(rfrmActual), vstrSourceProjectTypeName, lngFormClientAreaOffsetX, lngFormClientAreaOffsetY, strTypeName, lngHwnd, vstrCurrentSourceProjectName)
+			strRetXml = FormStartXml(strTag, strCompNamePrefix, strFormName, robjFormProcessor.ComponentCaptionGet(rfrmActual), lngWidth, lngHeight, robjFormProcessor.BorderStyle(rfrmActual), vstrSourceProjectTypeName, lngFormClientAreaOffsetX, lngFormClientAreaOffsetY, strTypeName, lngHwnd, vstrCurrentSourceProjectName)
 			
 			'------------ Get the sections if there are any and put in XML ----------------------------
 			strFormSectionsXML = robjFormProcessor.FormSectionsXML(rfrmActual)

@@ -51,9 +51,7 @@ Public Class CSourceProjectEmulator
     End Property
 
     Private Function getASP8ProjectName() As String
-        Dim prjName As String = ""
-        prjName = AddedAfterConversionToFixCompileErrors.getVS8ASPNetProjectName(m_project.FullName)
-        Return prjName
+        Return AddedAfterConversionToFixCompileErrors.getVS8ASPNetProjectName(m_project.FullName)
     End Function
 
     Public ReadOnly Property FileName As String Implements ISourceProject.FileName

@@ -56,8 +56,7 @@ L1:
 
     Private ReadOnly Property BaseFolder As String
         Get
-            Dim b As String = rDirNameFix(GlobalDefsAndVars.App_Path)
-            Return b
+            Return rDirNameFix(GlobalDefsAndVars.App_Path)
         End Get
     End Property
 

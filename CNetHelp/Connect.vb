@@ -203,7 +203,7 @@ ErrHandler:
 #End Region
 
     ''' <summary>
-    ''' Returns Init4DotNetApp's result, or the fixed code -2147222007 when any step throws. Each
+    ''' Returns Init4DotNetApp's result, or the fixed code RET_FAIL when any step throws. Each
     ''' call creates a new runtime context, client and dispatcher.
     ''' </summary>
     Public Function InitScreenshotDispatcher(Optional ByVal vstrHgpFullPath As String = "") As Long
@@ -226,7 +226,7 @@ ErrHandler:
 
         Catch ex As Exception
             ' Fixed failure code, returned in place of the dispatcher's result.
-            InitScreenshotDispatcher = -2147222007
+            InitScreenshotDispatcher = RET_FAIL
         End Try
 
     End Function

@@ -63,14 +63,12 @@ Friend Module Utils
     End Function
     Public ReadOnly Property Screen_TwipsPerPixelX() As Integer
         Get
-            Dim i As Integer = 1
-            Return i
+            Return 1
         End Get
     End Property
     Public ReadOnly Property Screen_TwipsPerPixelY() As Integer
         Get
-            Dim i As Integer = 1
-            Return i
+            Return 1
         End Get
     End Property
     Public Function FileExists(ByVal FileName As String) As Boolean
