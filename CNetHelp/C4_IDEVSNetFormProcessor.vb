@@ -324,11 +324,11 @@ lError:
 		' offsets.
 		Dim style As Integer = IClientFormProcessor_BorderStyle(rfrmActual)
 		
-		CType(CHelpGenClientAgent.HelpGenServerProxy, CHelpGenServerProxy).HelpGenServerObject.GetNonClientMetrics(style, sngInsideHeight, lngOffsetX, lngOffsetY)
+		CHelpGenClientAgent.HelpGenServerProxy.HelpGenServerObject.GetNonClientMetrics(style, sngInsideHeight, lngOffsetX, lngOffsetY)
 		
 		' A border style of 0 leaves the function at its default of 0. Otherwise the horizontal
 		' offset is four times the metric, so a metric of 2 gives 8.
-		If style > 0 Then IClientFormProcessor_FormClientAreaOffsetX = lngOffsetX * 4
+		If style > 0 Then IClientFormProcessor_FormClientAreaOffsetX = lngOffsetX * BORDER_WIDTH_MULTIPLIER
 		
 lError: 
 	End Function
@@ -342,11 +342,11 @@ lError:
 		
 		Dim style As Integer = IClientFormProcessor_BorderStyle(rfrmActual)
 		
-		CType(CHelpGenClientAgent.HelpGenServerProxy, CHelpGenServerProxy).HelpGenServerObject.GetNonClientMetrics(style, sngInsideHeight, lngOffsetX, lngOffsetY)
+		CHelpGenClientAgent.HelpGenServerProxy.HelpGenServerObject.GetNonClientMetrics(style, sngInsideHeight, lngOffsetX, lngOffsetY)
 		
 		' The inside height grows by the border allowance and then by the menu height. For
 		' example, 20 + 2 * 4 + 19 = 47 when a menu is present.
-		If style > 0 Then sngInsideHeight = sngInsideHeight + (lngOffsetX * 4)
+		If style > 0 Then sngInsideHeight = sngInsideHeight + (lngOffsetX * BORDER_WIDTH_MULTIPLIER)
 		
 		If IClientFormProcessor_FormHasMenus(rfrmActual) Then sngInsideHeight = sngInsideHeight + lngOffsetY
 		IClientFormProcessor_FormClientAreaOffsetY = sngInsideHeight
@@ -422,7 +422,7 @@ lError:
 		
 		' The window is found by its caption text under the host application's window. An empty
 		' caption from a failed read is passed on as it is.
-		lngFormHwnd = CType(CHelpGenClientAgent.HelpGenServerProxy, CHelpGenServerProxy).HelpGenServerObject.GetWindowHwnd(vlngHostAppHWND, sWinCaption, 0)
+		lngFormHwnd = CHelpGenClientAgent.HelpGenServerProxy.HelpGenServerObject.GetWindowHwnd(vlngHostAppHWND, sWinCaption, 0)
 		Connect.TraceLog.addMessage("IClientFormProcessor_GetComponentHwnd: WinCaption = " & sWinCaption & ", hwnd = " & CStr(lngFormHwnd), False)
 		
 		IClientFormProcessor_GetComponentHwnd = lngFormHwnd
