@@ -82,7 +82,7 @@ Module thisErrorHandle
 
             IamCatchingWith = 230
             ' Adds the log path request in front and a timestamped signature after.
-            strError = sgspRequest() & strError & (sgspSignature())
+            strError = supportRequest() & strError & (supportSignature())
 
             IamCatchingWith = 240
             Connect.TraceLog.addMessage(strError, True)
@@ -101,17 +101,17 @@ Module thisErrorHandle
     End Sub
 
 
-    Private Function sgspRequest() As String
+    Private Function supportRequest() As String
         Dim s As String
         s = "Runtime Error: please send xml log file " & vbNewLine
         s = s & "'" & Connect.TraceLog.traceLogFullPath & "'" & vbNewLine
         s = s & "to Help Generator support support@vendor.example" & vbNewLine
         s = s & vbNewLine
-        sgspRequest = s
+        supportRequest = s
     End Function
 
 
-    Private Function sgspSignature() As String
+    Private Function supportSignature() As String
         Dim s As String
         s = vbNewLine & vbNewLine
         s = s & "If you click [OK] button now then XML trace log will be opened in" & vbCrLf
@@ -124,7 +124,7 @@ Module thisErrorHandle
         s = s & "support@vendor.example" & vbNewLine
         s = s & vbNewLine & vbNewLine
         s = s & Date.Now.ToString
-        sgspSignature = s
+        supportSignature = s
     End Function
 
 
@@ -161,7 +161,7 @@ Module thisErrorHandle
             mdebug = True
 
 
-            strError = sgspRequest() & "1(SEH): " & debugErr & vbCrLf & vbCrLf & "2(SEH): " & e1.Message() & vbCrLf & vbCrLf & sgspSignature()
+            strError = supportRequest() & "1(SEH): " & debugErr & vbCrLf & vbCrLf & "2(SEH): " & e1.Message() & vbCrLf & vbCrLf & supportSignature()
 
             Connect.TraceLog.addMessage(strError, True)
 
